@@ -132,6 +132,7 @@ JustExit:
 
             'Actファイルを戻す
             If Dir(ActPath, FileAttribute.Normal) <> "" Then
+                IO.Directory.CreateDirectory(CommonCode.指定した階層上のパス(Target, 1))
                 FileCopy(ActPath, Target + "Act.ini")
                 Kill(ActPath)
             End If
