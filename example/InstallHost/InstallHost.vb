@@ -27,7 +27,7 @@ Module InstallHost
                 If CmdArgs(0) = "rollback" Then installer.Rollback(state) Else installer.Uninstall(state)
             End If
         Catch ex As Exception
-            Console.Error.WriteLine(ex.Message)
+            Console.Error.WriteLine(ex.GetType().FullName & ": " & ex.Message)
             Return 1
         End Try
         Return 0
