@@ -46,6 +46,16 @@ Public Class InstallerTests
         Return Run("InstallHost.exe", "install", "Target=" & TargetParameter, "SeihinVersion=10.2", "SubjectString=国語,Math")
     End Function
 
+    ''' <summary>
+    ''' Runs an install that must be refused, and returns what the installer's exception says.
+    ''' </summary>
+    Private Function Refusal(ByVal TargetParameter As String) As String
+        Dim result = Install(TargetParameter)
+        Assert.Equal(1, result.ExitCode)
+        Assert.StartsWith("System.Configuration.Install.InstallException: ", result.Errors)
+        Return result.Errors
+    End Function
+
     <Fact>
     Public Sub Install_RecordsTargetAndRunsUpdateStart()
         Run("SetupStart.exe")
@@ -62,10 +72,7 @@ Public Class InstallerTests
 
     <Fact>
     Public Sub Install_RefusedWithoutInstallSource()
-        Dim result = Install(Target)
-        Assert.Equal(1, result.ExitCode)
-        Assert.StartsWith("System.Configuration.Install.InstallException: ", result.Errors)
-        Assert.Contains("SetupStart.exe", result.Errors)
+        Assert.Contains("SetupStart.exe", Refusal(Target))
     End Sub
 
     <Theory>
@@ -76,10 +83,7 @@ Public Class InstallerTests
         IO.Directory.CreateDirectory(Root & "/Dalrorio/Other")
         IO.Directory.CreateDirectory(Root & "/Other/Dalrorio10")
         Run("SetupStart.exe")
-        Dim result = Install(Root & Path)
-        Assert.Equal(1, result.ExitCode)
-        Assert.StartsWith("System.Configuration.Install.InstallException: ", result.Errors)
-        Assert.Contains("Dalrorio\Dalrorio10\", result.Errors)
+        Assert.Contains("Dalrorio\Dalrorio10\", Refusal(Root & Path))
         Assert.Equal("", FreshRegistry.Open().Read("Target", CommonCode.レジストリ種別.LocalMachine))
     End Sub
 
