@@ -13,7 +13,9 @@ Public Module Programs
         Dim info As New ProcessStartInfo("mono", String.Join(" ", quoted)) With {.UseShellExecute = False, .RedirectStandardError = True}
         Using p As Process = Process.Start(info)
             If Not p.WaitForExit(120000) Then p.Kill()
-            Return (p.ExitCode, p.StandardError.ReadToEnd())
+            ' Mono's Windows Forms prints this line now and then when it sets up the keyboard of a
+            ' window; it is no error of the program's.
+            Return (p.ExitCode, p.StandardError.ReadToEnd().Replace("Could not set X locale modifiers" & vbLf, ""))
         End Using
     End Function
 End Module
