@@ -57,6 +57,7 @@ JustExit:
             ' This is the value that GetPath(Targetdir) later reads.
             CommonCode.レジストリ書き込み("SOFTWARE\\Dalrorio\\Dalrorio10", "Target", Target)
             CommonCode.レジストリ削除("SOFTWARE\\Dalrorio\\Dalrorio10", "InstallSource", CommonCode.レジストリ種別.CurrentUser)
+            CommonCode.レジストリ削除("SOFTWARE\\Dalrorio\\Dalrorio10", "InstallSource", CommonCode.レジストリ種別.LocalMachine)
 
             Dim P As New Process
             P.StartInfo.FileName = InstallSource + "\UpdateStart.exe"
