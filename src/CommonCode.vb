@@ -184,7 +184,9 @@ Public Class CommonCode
                 Case Else
                     Registry = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(フォルダのパス)
             End Select
-            Return Registry.GetValue(レジストリ名, 既定値)
+            Using Registry
+                Return Registry.GetValue(レジストリ名, 既定値)
+            End Using
         Catch ex As Exception
             Return 既定値
         End Try
@@ -212,7 +214,9 @@ Public Class CommonCode
         End Select
         ' CreateSubKey opens the key for writing, creating it if needed. Writing under
         ' LocalMachine needs administrator rights, and a failure here propagates to the caller.
-        Registry.CreateSubKey(フォルダのパス).SetValue(レジストリ名, 値)
+        Using Key As RegistryKey = Registry.CreateSubKey(フォルダのパス)
+            Key.SetValue(レジストリ名, 値)
+        End Using
     End Sub
     ''' <summary>
     ''' レジストリの値を削除します。
