@@ -1,6 +1,6 @@
 ' Stand-in for SetupStart.exe, the outside program that starts an install: it records its own
 ' folder as InstallSource under SOFTWARE\Dalrorio\Dalrorio10, in LocalMachine (where
-' CustomAction.Install reads it) and in CurrentUser (where Install removes it), and exits.
+' CustomAction.Install reads it) and in CurrentUser; Install removes it from both. Then it exits.
 Module SetupStart
     Sub Main()
         Dim folder As String = IO.Path.GetDirectoryName(Reflection.Assembly.GetEntryAssembly().Location)
