@@ -122,16 +122,12 @@ Public Class CommonCode
     ''' <remarks></remarks>
     Public Shared Sub フォルダのコピー(ByVal SourceDirectory As String, ByVal DestDirectory As String)
         Try
-            Dim A, B, C, D As String
-            D = ""
-            C = ""
-            ' C holds the separator to add when DestDirectory lacks a trailing one, so names join
+            Dim Separator As String
+            Separator = ""
+            ' The separator is added only when DestDirectory lacks a trailing one, so names join
             ' correctly either way.
-            If Right(SourceDirectory, 1) <> System.IO.Path.DirectorySeparatorChar Then
-                D = System.IO.Path.DirectorySeparatorChar
-            End If
             If Right(DestDirectory, 1) <> System.IO.Path.DirectorySeparatorChar Then
-                C = System.IO.Path.DirectorySeparatorChar
+                Separator = System.IO.Path.DirectorySeparatorChar
             End If
             If Not System.IO.Directory.Exists(DestDirectory) Then '存在しない場合
                 ' フォルダを作成する
@@ -145,15 +141,15 @@ Public Class CommonCode
             directoryInfo = New System.IO.DirectoryInfo(SourceDirectory)
             For Each fileInfo In directoryInfo.GetFiles()
                 ' Existing files at the destination are overwritten.
-                System.IO.File.Copy(fileInfo.FullName, DestDirectory & C & fileInfo.Name, True)
+                System.IO.File.Copy(fileInfo.FullName, DestDirectory & Separator & fileInfo.Name, True)
                 ' The copy keeps the source attributes, so they are reset here and the file stays
                 ' writable and deletable.
-                System.IO.File.SetAttributes(DestDirectory & C & fileInfo.Name, System.IO.FileAttributes.Normal) '復活
+                System.IO.File.SetAttributes(DestDirectory & Separator & fileInfo.Name, System.IO.FileAttributes.Normal) '復活
             Next
             'フォルダの配下のフォルダに対する再帰呼び出し
             directoryInfo = New System.IO.DirectoryInfo(SourceDirectory)
-            For Each direINfo As System.IO.DirectoryInfo In directoryInfo.GetDirectories()
-                フォルダのコピー(direINfo.FullName, DestDirectory & C & direINfo.Name)
+            For Each subDirectoryInfo As System.IO.DirectoryInfo In directoryInfo.GetDirectories()
+                フォルダのコピー(subDirectoryInfo.FullName, DestDirectory & Separator & subDirectoryInfo.Name)
             Next
         Catch ex As Exception
             ' Any failure at any nesting level surfaces as this ArgumentException. The original
