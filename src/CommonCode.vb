@@ -170,18 +170,18 @@ Public Class CommonCode
         ' missing key, missing value or access error all return the default. The default is "Not
         ' Found" when no default is passed.
         Try
-            Dim Registry As RegistryKey
+            Dim Key As RegistryKey
             Select Case レジストリ種別
                 Case CommonCode.レジストリ種別.LocalMachine
-                    Registry = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(フォルダのパス)
+                    Key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(フォルダのパス)
                 Case CommonCode.レジストリ種別.CurrentUser
-                    Registry = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(フォルダのパス)
+                    Key = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(フォルダのパス)
                 ' Unknown hive values use LocalMachine.
                 Case Else
-                    Registry = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(フォルダのパス)
+                    Key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(フォルダのパス)
             End Select
-            Using Registry
-                Return Registry.GetValue(レジストリ名, 既定値)
+            Using Key
+                Return Key.GetValue(レジストリ名, 既定値)
             End Using
         Catch ex As Exception
             Return 既定値
@@ -199,18 +199,18 @@ Public Class CommonCode
     ''' <param name="値"></param>
     ''' <remarks></remarks>
     Public Shared Sub レジストリ書き込み(ByVal フォルダのパス As String, ByVal レジストリ名 As String, ByVal 値 As Object, Optional ByVal レジストリ種別 As CommonCode.レジストリ種別 = CommonCode.レジストリ種別.LocalMachine)
-        Dim Registry As RegistryKey
+        Dim Hive As RegistryKey
         Select Case レジストリ種別
             Case CommonCode.レジストリ種別.LocalMachine
-                Registry = Microsoft.Win32.Registry.LocalMachine
+                Hive = Microsoft.Win32.Registry.LocalMachine
             Case CommonCode.レジストリ種別.CurrentUser
-                Registry = Microsoft.Win32.Registry.CurrentUser
+                Hive = Microsoft.Win32.Registry.CurrentUser
             Case Else
-                Registry = Microsoft.Win32.Registry.LocalMachine
+                Hive = Microsoft.Win32.Registry.LocalMachine
         End Select
         ' CreateSubKey opens the key for writing, creating it if needed. Writing under
         ' LocalMachine needs administrator rights, and a failure here propagates to the caller.
-        Using Key As RegistryKey = Registry.CreateSubKey(フォルダのパス)
+        Using Key As RegistryKey = Hive.CreateSubKey(フォルダのパス)
             Key.SetValue(レジストリ名, 値)
         End Using
     End Sub
@@ -222,18 +222,18 @@ Public Class CommonCode
     ''' <remarks></remarks>
     Public Shared Sub レジストリ削除(ByVal フォルダのパス As String, ByVal レジストリ名 As String, Optional ByVal レジストリ種別 As CommonCode.レジストリ種別 = CommonCode.レジストリ種別.LocalMachine)
         Try
-            Dim Registry As RegistryKey
+            Dim Key As RegistryKey
             Select Case レジストリ種別
                 Case CommonCode.レジストリ種別.LocalMachine
-                    Registry = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(フォルダのパス, True)
+                    Key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(フォルダのパス, True)
                 Case CommonCode.レジストリ種別.CurrentUser
-                    Registry = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(フォルダのパス, True)
+                    Key = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(フォルダのパス, True)
                 Case Else
-                    Registry = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(フォルダのパス, True)
+                    Key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(フォルダのパス, True)
             End Select
             ' With False, a missing value does not throw. A missing key, or any other error, is
             ' swallowed by the Catch.
-            Registry.DeleteValue(レジストリ名, False)
+            Key.DeleteValue(レジストリ名, False)
         Catch ex As Exception
 
         End Try
