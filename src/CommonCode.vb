@@ -291,7 +291,6 @@ Public Class CommonCode
     Public Shared Sub ウィンドウの位置とサイズの変更(ByVal ハンドル As IntPtr, ByVal 位置 As Point, ByVal サイズ As Size)
         ' A last argument of 1 makes the window repaint after the move.
         MoveWindow(ハンドル, 位置.X, 位置.Y, サイズ.Width, サイズ.Height, 1)
-        Return
     End Sub
     ''' <summary>
     ''' 指定したハンドルのウィンドウの位置とサイズを変更します
