@@ -42,14 +42,14 @@ Public Class CustomAction
                 If Dir(CommonCode.指定した階層上のパス(Target, 1), FileAttribute.Directory) = "Dalrorio10" Then
                     If Dir(CommonCode.指定した階層上のパス(Target, 2), FileAttribute.Directory) = "Dalrorio" Then
                         'OK
-                        GoTo JustExit
+                        GoTo TargetOK
                     End If
                 End If
             End If
             ' This is reached whenever any of the three checks fails. The GoTo is the only path
             ' that skips it.
             Throw New InstallException("[インストール フォルダの選択]画面でインストールするフォルダを変更した場合は、「Dalrorio\Dalrorio10\」という文字を追加してください")
-JustExit:
+TargetOK:
             ' Rollback and Uninstall read these keys back. Add throws if a key is already present.
             stateSaver.Add("Target", Target)
             stateSaver.Add("SeihinVersion", SeihinVersion)
