@@ -9,7 +9,7 @@ Public Class サイズ情報
             Return m_パス
         End Get
         Set(ByVal Value As String)
-            m_パス = value
+            m_パス = Value
         End Set
     End Property
 
@@ -21,7 +21,7 @@ Public Class サイズ情報
             Return m_サイズ
         End Get
         Set(ByVal Value As String)
-            m_サイズ = value
+            m_サイズ = Value
         End Set
     End Property
 
@@ -42,7 +42,7 @@ Public Class サイズ情報c
             Return CType(List(ID), サイズ情報)
         End Get
         Set(ByVal Value As サイズ情報)
-            List(ID) = value
+            List(ID) = Value
         End Set
     End Property
 
@@ -79,10 +79,10 @@ Public Class サイズ情報c
             If 結果 = "" Then
                 結果 &= サイズ情報.名前 & "(" & サイズ情報.サイズ & ")"
             Else
-                結果 &= vbcrlf & サイズ情報.名前 & "(" & サイズ情報.サイズ & ")"
+                結果 &= vbCrLf & サイズ情報.名前 & "(" & サイズ情報.サイズ & ")"
             End If
         Next
-        結果 &= vbcrlf & "合計(" & 合計サイズ & ")"
+        結果 &= vbCrLf & "合計(" & 合計サイズ & ")"
         Return 結果
     End Function
 
